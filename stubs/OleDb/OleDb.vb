@@ -80,7 +80,8 @@ Namespace Global.System.Data.OleDb
                     rows.Add(values)
                 End While
                 For i As Integer = 0 To reader.FieldCount - 1
-                    Dim first As Object = rows.Select(Function(r) r(i)).FirstOrDefault(Function(v) Not IsDBNull(v))
+                    Dim ordinal As Integer = i
+                    Dim first As Object = rows.Select(Function(r) r(ordinal)).FirstOrDefault(Function(v) Not IsDBNull(v))
                     table.Columns.Add(reader.GetName(i), If(first Is Nothing, GetType(Object), first.GetType()))
                 Next
             End Using
