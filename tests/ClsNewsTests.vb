@@ -119,41 +119,15 @@ Public Class ClsNewsTests
         Assert.Equal(1L, ClsNews.GetNews(dbutil, dbcnn, 2).Rows(0)("Published"))
     End Sub
 
-    <Fact> Public Sub Job7_GetNewsShowsTheButtonText()
-        AddSections()
-        AddNews(1, 1, FormatDate(Today), "NULL", 1)
-        AddNews(2, 1, FormatDate(Today), "NULL", 0)
-        Dim rsNews As DataTable = ClsNews.GetNews(dbutil, dbcnn, -1, -1, -1)
-        Assert.Equal(New Object() {"กดเพื่องดเผยแพร่", "กดเพื่อเผยแพร่"}, rsNews.Rows.Cast(Of DataRow)().OrderBy(Function(r) r("ContentID")).Select(Function(r) r("Status")))
-    End Sub
-
-    <Fact> Public Sub Job8_ShopFeed()
-        AddSections()
-        AddNews(1, 1, FormatDate(Today), "NULL", 1, 1)
-        AddNews(2, 1, Yesterday, Tomorrow, 1, 1, 2)
-        Dim feed As DataTable = ClsNews.GetNewsForXMLFile(dbutil, dbcnn, 1)
-        Assert.Equal({1, 2}, Sorted(feed, "ContentID"))
-        Assert.Equal(New Object() {"S01:Siam", "S01:Siam"}, Column(feed, "ShopName"))
-    End Sub
-
-    <Fact> Public Sub Job9_Staff()
-        Assert.Equal(New Object() {"Somchai Jaidee", "Malee Sukjai"}, Column(ClsNews.GetStaff(dbutil, dbcnn), "StaffName"))
-        Assert.Equal({2}, Sorted(ClsNews.GetStaff(dbutil, dbcnn, 2), "StaffID"))
-        Assert.Equal(2, ClsNews.GetStaff(dbutil, dbcnn, 0).Rows.Count)
-    End Sub
-
-    <Fact> Public Sub GetShop_LeavesOutEndedEventShops_ZeroMeansEveryType()
-        Assert.Equal({1, 2, 4}, Sorted(ClsNews.GetShop(dbutil, dbcnn, 0), "ProductlevelID"))
-        Assert.Equal({4}, Sorted(ClsNews.GetShop(dbutil, dbcnn, 2), "ProductlevelID"))
-    End Sub
-
-    <Fact> Public Sub GetNews_StatesAndFilters()
+    <Fact> Public Sub Job7_GetNews_StatesFiltersAndButtonText()
         AddSections()
         AddNews(1, 1, FormatDate(Today), "NULL", 1)
         AddNews(2, 1, FormatDate(Today), "NULL", 0)
         AddNews(3, 1, FormatDate(Today.AddDays(-9)), Yesterday, 1)
         AddNews(4, 2, FormatDate(Today), Tomorrow, 1)
-        Assert.Equal({1, 2, 3, 4}, Sorted(ClsNews.GetNews(dbutil, dbcnn, -1, -1, -1), "ContentID"))
+        Dim rsNews As DataTable = ClsNews.GetNews(dbutil, dbcnn, -1, -1, -1)
+        Assert.Equal({1, 2, 3, 4}, Sorted(rsNews, "ContentID"))
+        Assert.Equal(New Object() {"กดเพื่องดเผยแพร่", "กดเพื่อเผยแพร่"}, rsNews.Rows.Cast(Of DataRow)().OrderBy(Function(r) r("ContentID")).Take(2).Select(Function(r) r("Status")))
         Assert.Equal({1, 4}, Sorted(ClsNews.GetNews(dbutil, dbcnn, -1, -1, 1), "ContentID"))
         Assert.Equal({2}, Sorted(ClsNews.GetNews(dbutil, dbcnn, -1, -1, 2), "ContentID"))
         Assert.Equal({3}, Sorted(ClsNews.GetNews(dbutil, dbcnn, -1, -1, 3), "ContentID"))
@@ -161,7 +135,7 @@ Public Class ClsNewsTests
         Assert.Equal({1}, Sorted(ClsNews.GetNews(dbutil, dbcnn, -1, 1, 1), "ContentID"))
     End Sub
 
-    <Fact> Public Sub ShopFeed_LeavesOutWhatIsNotLiveForTheShop()
+    <Fact> Public Sub Job8_ShopFeed_LeavesOutWhatIsNotLiveForTheShop()
         AddSections()
         AddNews(1, 1, Tomorrow, "NULL", 1, 1)
         AddNews(2, 1, Yesterday, Yesterday, 1, 1)
@@ -174,7 +148,21 @@ Public Class ClsNewsTests
         ClsNews.DeleteCategory(dbutil, dbcnn, 3)
         AddNews(7, 1, Yesterday, "NULL", 1, 2)
         AddNews(8, 1, Yesterday, FormatDate(Today), 1, 1)
-        Assert.Equal({8}, Sorted(ClsNews.GetNewsForXMLFile(dbutil, dbcnn, 1), "ContentID"))
+        AddNews(9, 1, FormatDate(Today), "NULL", 1, 1, 2)
+        Dim feed As DataTable = ClsNews.GetNewsForXMLFile(dbutil, dbcnn, 1)
+        Assert.Equal({8, 9}, Sorted(feed, "ContentID"))
+        Assert.Equal(New Object() {"S01:Siam", "S01:Siam"}, Column(feed, "ShopName"))
+    End Sub
+
+    <Fact> Public Sub Job9_Staff()
+        Assert.Equal(New Object() {"Somchai Jaidee", "Malee Sukjai"}, Column(ClsNews.GetStaff(dbutil, dbcnn), "StaffName"))
+        Assert.Equal({2}, Sorted(ClsNews.GetStaff(dbutil, dbcnn, 2), "StaffID"))
+        Assert.Equal(2, ClsNews.GetStaff(dbutil, dbcnn, 0).Rows.Count)
+    End Sub
+
+    <Fact> Public Sub GetShop_LeavesOutEndedEventShops_ZeroMeansEveryType()
+        Assert.Equal({1, 2, 4}, Sorted(ClsNews.GetShop(dbutil, dbcnn, 0), "ProductlevelID"))
+        Assert.Equal({4}, Sorted(ClsNews.GetShop(dbutil, dbcnn, 2), "ProductlevelID"))
     End Sub
 
     <Fact> Public Sub ShopFeed_GivesTheNewestTen()
