@@ -58,9 +58,10 @@ Namespace Global.System.Data.OleDb
                 If c = "'"c Then quoted = Not quoted
                 text.Append(If(c = "+"c AndAlso Not quoted, "||", c.ToString()))
             Next
-            Dim top As Match = Regex.Match(text.ToString(), "^\s*select\s+top\s+(\d+)\s+", RegexOptions.IgnoreCase)
-            If Not top.Success Then Return text.ToString()
-            Return "select " & text.ToString().Substring(top.Length) & " limit " & top.Groups(1).Value
+            Dim result As String = text.ToString()
+            Dim top As Match = Regex.Match(result, "^\s*select\s+top\s+(\d+)\s+", RegexOptions.IgnoreCase)
+            If Not top.Success Then Return result
+            Return "select " & result.Substring(top.Length) & " limit " & top.Groups(1).Value
         End Function
     End Class
 
