@@ -49,15 +49,18 @@ Public Class ClsNews
     Public Shared Function UpdateSection(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal SectionID As Integer, ByVal SectionTitle As String, ByVal SectionDesctription As String) As Boolean
         Dim sql_str As String = "Update feedsection Set SectionTitle='" & SectionTitle.Replace("'", "''") & "',SectionDescription='" & SectionDesctription.Replace("'", "''") & "' Where SectionID=" & SectionID
         dbutil.sqlExecute(sql_str, dbcnn)
+        Return True
     End Function
     Public Shared Function DeletedSection(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal SectionID As Integer) As Boolean
         Dim sql_str As String = "Update feedsection Set Deleted=1 Where SectionID=" & SectionID
         dbutil.sqlExecute(sql_str, dbcnn)
+        Return True
     End Function
     Public Shared Function InsertSection(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal SectionID As Integer, ByVal SectionTitle As String, ByVal SectionDesctription As String) As Boolean
         Dim sql_str As String = "Insert Into feedsection(SectionID,SectionTitle,SectionDescription,Deleted,Published)" & _
                                 "Values(" & SectionID & ",'" & SectionTitle.Replace("'", "''") & "','" & SectionDesctription.Replace("'", "''") & "',0,1)"
         dbutil.sqlExecute(sql_str, dbcnn)
+        Return True
     End Function
     Public Shared Function GetMaxCategory(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection) As Integer
         Dim rsuser As New DataTable
@@ -89,10 +92,12 @@ Public Class ClsNews
         Dim sql_str As String = "Update feedcategory Set CategoryTitle='" & CategoryTitle.Replace("'", "''") & "',CategoryDescription='" & CategoryDescription.Replace("'", "''") & _
                                 "',SectionID=" & SectionID & " Where CategoryID=" & CategoryID
         dbutil.sqlExecute(sql_str, dbcnn)
+        Return True
     End Function
     Public Shared Function DeleteCategory(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal CategoryID As Integer) As Boolean
         Dim sql_str As String = "Update feedcategory Set Deleted=1 Where CategoryID=" & CategoryID
         dbutil.sqlExecute(sql_str, dbcnn)
+        Return True
     End Function
     Public Shared Function InsertCategory(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal CategoryID As Integer, ByVal CategoryTitle As String, _
                                           ByVal CategoryDescription As String, ByVal SectionID As Integer) As Boolean
@@ -100,6 +105,7 @@ Public Class ClsNews
                                 "Values(" & CategoryID & ",'" & CategoryTitle.Replace("'", "''") & "','" & CategoryDescription.Replace("'", "''") & "',1," & _
                                         SectionID & ",0)"
         dbutil.sqlExecute(sql_str, dbcnn)
+        Return True
     End Function
     Public Shared Function InsertNews(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal dbTrans As OleDbTransaction, ByVal NewsID As Integer, ByVal Titel As String, ByVal Description As String, ByVal Detail As String, ByVal SectionID As Integer, ByVal CategoryID As Integer, ByVal StartDate As String, _
                                       ByVal EndDate As String, ByVal Activate As Integer, ByVal StaffID As Integer, ByVal FileType As Integer) As Boolean
@@ -116,21 +122,25 @@ Public Class ClsNews
 
         sql_str += "," & StaffID & "," & FileType & ")"
         dbutil.sqlExecute(sql_str, dbcnn, dbTrans)
+        Return True
     End Function
     Public Shared Function InsertNewsLink(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal dbTrans As OleDbTransaction, ByVal NewsID As Integer, ByVal ShopID As Integer) As Boolean
         Dim sql_str As String = "Insert Into feedlink(ContentID,ShopID)" & _
                                 "Values(" & NewsID & ", " & ShopID & " )"
         dbutil.sqlExecute(sql_str, dbcnn, dbTrans)
+        Return True
     End Function
     'New Module Folder
     Public Shared Function InsertNewsProperty(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal dbTrans As OleDbTransaction, ByVal NewsID As Integer, ByVal PathFolder As String) As Boolean
         Dim sql_str As String = "Insert Into FeedProperty(ID,FeedFolder)" & _
                                 "Values(" & NewsID & ", '" & Replace(PathFolder, "'", "''") & "' )"
         dbutil.sqlExecute(sql_str, dbcnn, dbTrans)
+        Return True
     End Function
     Public Shared Function DeletedNewsLink(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal dbTrans As OleDbTransaction, ByVal NewsID As Integer) As Boolean
         Dim sql_str As String = "Delete From feedlink Where ContentID=" & NewsID
         dbutil.sqlExecute(sql_str, dbcnn, dbTrans)
+        Return True
     End Function
     Public Shared Function UpdateNews(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal dbTrans As OleDbTransaction, ByVal NewsID As Integer, ByVal Titel As String, ByVal Description As String, ByVal Detail As String, ByVal SectionID As Integer, ByVal CategoryID As Integer, ByVal StartDate As String, _
                                       ByVal EndDate As String, ByVal Activate As Integer, ByVal StaffID As Integer, ByVal FileType As Integer) As Boolean
@@ -145,10 +155,12 @@ Public Class ClsNews
 
         sql_str += ",Published=" & Activate & ",UpdateStaffID=" & StaffID & " Where ContentID=" & NewsID
         dbutil.sqlExecute(sql_str, dbcnn, dbTrans)
+        Return True
     End Function
     Public Shared Function DeletedNews(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal NewsID As Integer) As Boolean
         Dim sql_str As String = "Update feedcontent Set Deleted=1,Modified=" & FormatDateTime(Now()) & " Where ContentID=" & NewsID
         dbutil.sqlExecute(sql_str, dbcnn)
+        Return True
     End Function
     Public Shared Function ActevateNews(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal NewsID As Integer, ByVal Actevate As Integer) As Boolean
         Dim sql_str As String
