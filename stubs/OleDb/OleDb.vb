@@ -16,9 +16,6 @@ Namespace Global.System.Data.OleDb
         Public Sub Open()
             Inner.Open()
         End Sub
-        Public Sub Close()
-            Inner.Close()
-        End Sub
         Public Function BeginTransaction() As OleDbTransaction
             Return New OleDbTransaction(Inner.BeginTransaction())
         End Function
