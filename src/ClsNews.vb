@@ -193,7 +193,6 @@ Public Class ClsNews
         Dim rsnews1 As New DataTable
         Dim rsnews2 As New DataTable
         Dim NewsID As String = ""
-        Dim NewsFinishID As String = ""
         Select Case Activate
             Case -1
                 rsnews1 = dbutil.List("select * from feedcontent where finishpublished <" & FormatDate(Now()), dbcnn)
@@ -305,8 +304,6 @@ Public Class ClsNews
     End Function
     Public Shared Function GetNewsForXMLFile(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection, ByVal ShopID As Integer) As DataTable
         Dim sql_str As String
-        Dim DateTime As DateTime = Now()
-        DateTime = DateTime.AddYears(0)
         Dim rsnews1 As New DataTable
         Dim NewsID As String = ""
         rsnews1 = dbutil.List("select * from feedcontent where finishpublished <" & FormatDate(Now()), dbcnn)
