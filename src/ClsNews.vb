@@ -11,7 +11,7 @@ Public Class ClsNews
         If rsShop.Rows.Count > 0 Then
             For i As Integer = 0 To rsShop.Rows.Count() - 1
                 If ShopID = "" Then
-                    ShopID = CType(rsShop.Rows(i)("ProductlevelId"), String)
+                    ShopID = rsShop.Rows(i)("ProductlevelId")
                 Else
                     ShopID += "," & rsShop.Rows(i)("ProductlevelId")
                 End If
@@ -199,7 +199,7 @@ Public Class ClsNews
                 If rsnews1.Rows.Count > 0 Then
                     For index1 As Integer = 0 To rsnews1.Rows.Count() - 1
                         If NewsID = "" Then
-                            NewsID = CType(rsnews1.Rows(index1)("ContentID"), String)
+                            NewsID = rsnews1.Rows(index1)("ContentID")
                         Else
                             NewsID &= "," & rsnews1.Rows(index1)("ContentID")
                         End If
@@ -225,7 +225,7 @@ Public Class ClsNews
                 If rsnews1.Rows.Count > 0 Then
                     For index1 As Integer = 0 To rsnews1.Rows.Count() - 1
                         If NewsID = "" Then
-                            NewsID = CType(rsnews1.Rows(index1)("ContentID"), String)
+                            NewsID = rsnews1.Rows(index1)("ContentID")
                         Else
                             NewsID &= "," & rsnews1.Rows(index1)("ContentID")
                         End If
@@ -255,7 +255,7 @@ Public Class ClsNews
                 If rsnews1.Rows.Count > 0 Then
                     For index1 As Integer = 0 To rsnews1.Rows.Count() - 1
                         If NewsID = "" Then
-                            NewsID = CType(rsnews1.Rows(index1)("ContentID"), String)
+                            NewsID = rsnews1.Rows(index1)("ContentID")
                         Else
                             NewsID &= "," & rsnews1.Rows(index1)("ContentID")
                         End If
@@ -310,7 +310,7 @@ Public Class ClsNews
         If rsnews1.Rows.Count > 0 Then
             For index1 As Integer = 0 To rsnews1.Rows.Count() - 1
                 If NewsID = "" Then
-                    NewsID = CType(rsnews1.Rows(index1)("ContentID"), String)
+                    NewsID = rsnews1.Rows(index1)("ContentID")
                 Else
                     NewsID &= "," & rsnews1.Rows(index1)("ContentID")
                 End If
