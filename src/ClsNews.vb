@@ -29,13 +29,13 @@ Public Class ClsNews
         Return dbutil.List(sql_str, dbcnn)
     End Function
     Public Shared Function GetMaxSection(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection) As Integer
-        Dim rsuser As New DataTable
+        Dim rsSection As New DataTable
         Dim sql As String = "Select Max(SectionID)as MaxID from feedsection"
-        rsuser = dbutil.List(sql, dbcnn)
-        If IsDBNull(rsuser.Rows(0).Item(0)) Then
+        rsSection = dbutil.List(sql, dbcnn)
+        If IsDBNull(rsSection.Rows(0).Item(0)) Then
             Return 1
         Else
-            Return rsuser.Rows(0).Item(0) + 1
+            Return rsSection.Rows(0).Item(0) + 1
         End If
     End Function
     Public Shared Function GetSection(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection) As DataTable
@@ -63,13 +63,13 @@ Public Class ClsNews
         Return True
     End Function
     Public Shared Function GetMaxCategory(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection) As Integer
-        Dim rsuser As New DataTable
+        Dim rsCategory As New DataTable
         Dim sql As String = "Select Max(CategoryID) as MaxID From feedcategory"
-        rsuser = dbutil.List(sql, dbcnn)
-        If IsDBNull(rsuser.Rows(0).Item(0)) Then
+        rsCategory = dbutil.List(sql, dbcnn)
+        If IsDBNull(rsCategory.Rows(0).Item(0)) Then
             Return 1
         Else
-            Return rsuser.Rows(0).Item(0) + 1
+            Return rsCategory.Rows(0).Item(0) + 1
         End If
     End Function
     Public Shared Function GetCategory(ByVal dbutil As CDBUtil, ByVal dbcnn As OleDbConnection) As DataTable
