@@ -50,11 +50,11 @@ Public Class ClsNewsTests
         Return Column(table, name).Select(Function(v) CInt(v)).OrderBy(Function(v) v).ToArray()
     End Function
 
-    <Fact> Public Sub Job1_GetShop_ListsCodeAndNameOfAShopType()
+    <Fact> Public Sub GetShop_ListsCodeAndNameOfAShopType()
         Assert.Equal(New Object() {"S01:Siam", "S02:Chiang Mai"}, Column(ClsNews.GetShop(dbutil, dbcnn, 1), "ShopName"))
     End Sub
 
-    <Fact> Public Sub Job2_Sections()
+    <Fact> Public Sub Sections_AddChangeDeleteAndList()
         Assert.Equal(1, ClsNews.GetMaxSection(dbutil, dbcnn))
         ClsNews.InsertSection(dbutil, dbcnn, 1, "Promotions", "")
         ClsNews.InsertSection(dbutil, dbcnn, 2, "Events", "")
@@ -68,7 +68,7 @@ Public Class ClsNewsTests
         Assert.Equal(0, ClsNews.GetSection(dbutil, dbcnn, 2).Rows.Count)
     End Sub
 
-    <Fact> Public Sub Job3_Categories()
+    <Fact> Public Sub Categories_AddChangeDeleteAndListBySection()
         AddSections()
         Assert.Equal(4, ClsNews.GetMaxCategory(dbutil, dbcnn))
         ClsNews.UpdateCategory(dbutil, dbcnn, 1, "Moved", "", 2)
@@ -80,7 +80,7 @@ Public Class ClsNewsTests
         Assert.Equal(New Object() {"Moved"}, Column(ClsNews.GetCategoryList(dbutil, dbcnn, 1, 2), "CategoryTitle"))
     End Sub
 
-    <Fact> Public Sub Job4_WriteNewsInATransaction()
+    <Fact> Public Sub WriteNewsInATransaction()
         AddSections()
         Assert.Equal(0, ClsNews.GetMaxIDNews(dbutil, dbcnn))
         AddNews(1, 1, FormatDate(Today), "NULL", 1)
@@ -96,7 +96,7 @@ Public Class ClsNewsTests
         Assert.Equal(1L, ClsNews.GetNews(dbutil, dbcnn, 2).Rows(0)("Deleted"))
     End Sub
 
-    <Fact> Public Sub Job5_LinksAndFolder()
+    <Fact> Public Sub NewsLinksAndFolder()
         AddSections()
         AddNews(1, 1, FormatDate(Today), "NULL", 1, 1, 2)
         Dim dbTrans As OleDbTransaction = dbcnn.BeginTransaction()
@@ -109,7 +109,7 @@ Public Class ClsNewsTests
         Assert.Equal(New Object() {"News/1"}, Column(dbutil.List("Select FeedFolder From FeedProperty Where ID=1", dbcnn), "FeedFolder"))
     End Sub
 
-    <Fact> Public Sub Job6_ActevateNewsFlipsTheState()
+    <Fact> Public Sub ActevateNewsFlipsTheState()
         AddSections()
         AddNews(1, 1, FormatDate(Today), "NULL", 1)
         AddNews(2, 1, FormatDate(Today), "NULL", 0)
@@ -119,7 +119,7 @@ Public Class ClsNewsTests
         Assert.Equal(1L, ClsNews.GetNews(dbutil, dbcnn, 2).Rows(0)("Published"))
     End Sub
 
-    <Fact> Public Sub Job7_GetNews_StatesFiltersAndButtonText()
+    <Fact> Public Sub GetNews_StatesFiltersAndButtonText()
         AddSections()
         AddNews(1, 1, FormatDate(Today), "NULL", 1)
         AddNews(2, 1, FormatDate(Today), "NULL", 0)
@@ -135,7 +135,7 @@ Public Class ClsNewsTests
         Assert.Equal({1}, Sorted(ClsNews.GetNews(dbutil, dbcnn, -1, 1, 1), "ContentID"))
     End Sub
 
-    <Fact> Public Sub Job8_ShopFeed_LeavesOutWhatIsNotLiveForTheShop()
+    <Fact> Public Sub ShopFeed_LeavesOutWhatIsNotLiveForTheShop()
         AddSections()
         AddNews(1, 1, Tomorrow, "NULL", 1, 1)
         AddNews(2, 1, Yesterday, Yesterday, 1, 1)
@@ -154,7 +154,7 @@ Public Class ClsNewsTests
         Assert.Equal(New Object() {"S01:Siam", "S01:Siam"}, Column(feed, "ShopName"))
     End Sub
 
-    <Fact> Public Sub Job9_Staff()
+    <Fact> Public Sub Staff_AllOrOne()
         Assert.Equal(New Object() {"Somchai Jaidee", "Malee Sukjai"}, Column(ClsNews.GetStaff(dbutil, dbcnn), "StaffName"))
         Assert.Equal({2}, Sorted(ClsNews.GetStaff(dbutil, dbcnn, 2), "StaffID"))
         Assert.Equal(2, ClsNews.GetStaff(dbutil, dbcnn, 0).Rows.Count)
